@@ -5,6 +5,7 @@ Partial Public Class WADImgSelectBox
     ''' directories are known.
     ''' </summary>
     Public Sub New()
+        InitializeComponent()
         Mode = BExFileSelectMode.ANYFILE
         Foldername = WADMimeServer.GetDefaultDir(WADMimeServer.EnumMimeType.IMG)
         DirectCast(Me, UserControl).Text = WADMimeServer.GetDefaultDir(WADMimeServer.EnumMimeType.IMG)

@@ -133,7 +133,7 @@ Public Class WADMimeServer
 	''' The folder must exist before WriteXml. A failed write is only logged, so the edits stay
 	''' in memory but are not there at the next start.
 	''' </summary>
-	Friend Shared Sub AcceptChanges()
+	Public Shared Sub AcceptChanges()
            msDTSMimes.MIMEDIRECTORY.AcceptChanges()
            BExFileServices.AssurePathExists(BExFileServices.ExtractPath(Resources.DTSMimeDirectoriesUSER))
            Dim lsFN As String = BExFileServices.ResolveFilename(Resources.DTSMimeDirectoriesUSER)

@@ -22,7 +22,7 @@ Public Class WADStyleSheetServer
     ''' A stylesheet is parsed only if it is not cached yet and its local file exists. A cached
     ''' sheet is never re-read, even when its file has changed.
     ''' </summary>
-    Friend Shared Sub LoadStyleSheets(ByVal iHTMLElement As mshtml.IHTMLElement)
+    Public Shared Sub LoadStyleSheets(ByVal iHTMLElement As mshtml.IHTMLElement)
 
         Dim ls As System.Collections.ArrayList
         ls = ExtractStyleSheets(iHTMLElement)
@@ -107,7 +107,7 @@ Public Class WADStyleSheetServer
 
         lStyles = iStyleSheetContent
 
-        lStyles = Regex.Replace(lStyles, "\/\*(.*)(?=\*\/)\*\/", "")
+        lStyles = Regex.Replace(lStyles, "\/\*(.*?)(?=\*\/)\*\/", "")
         ' Empties every brace block that holds no nested braces, so only selectors stay, e.g.
         ' "td.x { color:red }" becomes "td.x {}".
         lStyles = Regex.Replace(lStyles, "\{[^{}]+\}", "{}")
