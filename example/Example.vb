@@ -40,8 +40,9 @@ Module Example
                 Environment.CurrentDirectory = Path.GetDirectoryName(Path.GetFullPath(iArgs(0)))
                 WADStyleSheetServer.LoadStyleSheets(New mshtml.HTMLDocument(File.ReadAllText(Path.GetFileName(iArgs(0)))).body)
                 For Each lrv As DataRowView In WADStyleSheetServer.AvailableClassNames(iArgs(1))
-                    lClassNames.Items.Add(lrv("TAGNAME") & "." & lrv("CSSCLASSNAME"))
-                    Console.WriteLine("class name for " & iArgs(1) & ": " & lrv("TAGNAME") & "." & lrv("CSSCLASSNAME"))
+                    Dim lsName As String = lrv("TAGNAME") & "." & lrv("CSSCLASSNAME")
+                    lClassNames.Items.Add(lsName)
+                    Console.WriteLine("class name for " & iArgs(1) & ": " & lsName)
                 Next
             End Sub
         Application.Run(lForm)
