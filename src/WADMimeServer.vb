@@ -82,7 +82,7 @@ Public Class WADMimeServer
            RectifyMimeDirectoryEntry(lrMimeDirectory)
 
 
-           lrMimeDirectory = msDTSMimes.MIMEDIRECTORY.AddMIMEDIRECTORYRow(False, "SAP/BW/BEX/StyleSheets/", "%TEMP%/SAP_BW_MIME/SAP/MIME/SAP/BW/BEX/Icons", "/SAP/BW/Mime/BEx/Stylesheets", "", "", "")
+           lrMimeDirectory = msDTSMimes.MIMEDIRECTORY.AddMIMEDIRECTORYRow(False, "SAP/BW/BEX/StyleSheets/", "%TEMP%/SAP_BW_MIME/SAP/BW/BEX/StyleSheets", "/SAP/BW/Mime/BEx/Stylesheets", "", "", "")
            RectifyMimeDirectoryEntry(lrMimeDirectory)
 
            lrMimeDirectory = msDTSMimes.MIMEDIRECTORY.AddMIMEDIRECTORYRow(False, "SAP/BW/Customer/", "%TEMP%/SAP_BW_MIME/SAP/BW/Customer", "/SAP/BW/Mime/Customer/", "", "", "")
@@ -219,7 +219,7 @@ Public Class WADMimeServer
            Dim lqDTSMIMEDIR As DTSMimeDirectories.MIMEDIRECTORYRow
 
            For Each lDTSMYMIME In lMimeDataX
-               lqDTSMIMEDIR = BExCommonData.SelectSingleRow(msDTSMimes.MIMEDIRECTORY, "MIMEDIR = '" & lDTSMYMIME.NAME & "'")
+               lqDTSMIMEDIR = BExCommonData.SelectSingleRow(msDTSMimes.MIMEDIRECTORY, "MIMEDIR = '" & If(lDTSMYMIME.NAME.StartsWith("/"), lDTSMYMIME.NAME.Substring(1), lDTSMYMIME.NAME).Replace("'", "''") & "'")
                If lqDTSMIMEDIR Is Nothing Then
                    ' New rows get an empty mount and prefix.
                    lqDTSMIMEDIR = msDTSMimes.MIMEDIRECTORY.AddMIMEDIRECTORYRow(False, lDTSMYMIME.NAME, "", "", "", "", "")

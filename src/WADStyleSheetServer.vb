@@ -31,7 +31,7 @@ Public Class WADStyleSheetServer
         Dim lrrStyleSheet As DTSStyleSheets.STYLESHEETRow, ls0 As String
         For Each lUrl In ls
             lFn = WADMimeServer.ResolveURLToFN(lUrl)
-            lrrStyleSheet = BExCommonData.SelectSingleRow(msDTSStyles.STYLESHEET, "STYLESHEET='" & lUrl & "'")
+            lrrStyleSheet = BExCommonData.SelectSingleRow(msDTSStyles.STYLESHEET, "STYLESHEET='" & lUrl.Replace("'", "''") & "'")
             If lrrStyleSheet Is Nothing AndAlso System.IO.File.Exists(lFn) Then
                 ls0 = BExFileServices.FileToStringFN(lFn)
                 LoadStyleSheet(lUrl, ls0)
@@ -100,7 +100,7 @@ Public Class WADStyleSheetServer
         Dim lmatchOuterBlock As Match, lmatchInnerBlock As Match
         Dim li As Integer, lj As Integer, lsInner As String
         Dim lrrStyleSheet As DataRow
-        lrrStyleSheet = BExCommonData.SelectSingleRow(msDTSStyles.STYLESHEET, "STYLESHEET='" & iStyleSheetRelativeURL & "'")
+        lrrStyleSheet = BExCommonData.SelectSingleRow(msDTSStyles.STYLESHEET, "STYLESHEET='" & iStyleSheetRelativeURL.Replace("'", "''") & "'")
         If Not lrrStyleSheet Is Nothing Then lrrStyleSheet.Delete()
         msDTSStyles.STYLESHEET.AcceptChanges()
         RemoveStyleSheetClassnames(iStyleSheetRelativeURL)
@@ -159,7 +159,7 @@ Public Class WADStyleSheetServer
 
     Private Shared Sub RemoveStyleSheetClassnames(ByVal iStyleSheetName As String)
         Dim qrRow As DataRow
-        Dim qraRows() As DataRow = KnownCSSClassNames.Select("STYLESHEET='" & iStyleSheetName & "'")
+        Dim qraRows() As DataRow = KnownCSSClassNames.Select("STYLESHEET='" & iStyleSheetName.Replace("'", "''") & "'")
         KnownCSSClassNames.BeginInit()
         For Each qrRow In qraRows
             qrRow.Delete()

@@ -37,7 +37,7 @@ Namespace mshtml
                 If lMatch.Groups(1).Value.ToLower = "style" Then
                     mSheets.Add(New StyleSheet(""))
                 ElseIf Regex.IsMatch(lsTag, "\brel\s*=\s*[""']?stylesheet\b", RegexOptions.IgnoreCase) Then
-                    mSheets.Add(New StyleSheet(Regex.Match(lsTag, "\bhref\s*=\s*[""']?([^""'\s>]*)", RegexOptions.IgnoreCase).Groups(1).Value))
+                    mSheets.Add(New StyleSheet(Regex.Match(lsTag, "\bhref\s*=\s*(?:""(?<v>[^""]*)|'(?<v>[^']*)|(?<v>[^\s>]*))", RegexOptions.IgnoreCase).Groups("v").Value))
                 End If
             Next
         End Sub
