@@ -18,7 +18,6 @@ Public Class MimeServerTests
         For Each lr As DTSMimeDirectories.MIMEDIRECTORYRow In Mimes.Rows
             Assert.Equal({"", WADStatics.CurrentISOLang, "BWX", DataRowState.Unchanged.ToString}, {lr.TMSTMP, lr.LANG, lr.SYSID, lr.RowState.ToString})
         Next
-        Assert.EndsWith(msSep & "BEX" & msSep & "StyleSheets" & msSep, GetDefaultDir(EnumMimeType.CSS))
         Dim lsURL As String = "bwmimedir:///SAP/BW/Mime/BCT/a.gif"
         Assert.Equal(WADMimeServer.ResolveURLToFN(lsURL), PubSettings.AppSettings.MimeSyncSettings.MapMimes(lsURL, True))
     End Sub

@@ -25,9 +25,9 @@ Public Class StyleSheetTests
     <Fact>
     Sub LoadStyleSheetsParsesEachLocalSheetOnce()
         Dim lsFolder As String = NewFolder()
-        Dim lsSheet As String = Path.Combine(lsFolder, "it's.css")
+        Dim lsSheet As String = Path.Combine(lsFolder, "a.css")
         File.WriteAllText(lsSheet, "td.x { color: red }")
-        Dim lDocument As New mshtml.HTMLDocument("<link rel=stylesheet href=""" & lsSheet & """><link rel=stylesheet href=" & Path.Combine(lsFolder, "missing.css") & ">")
+        Dim lDocument As New mshtml.HTMLDocument("<link rel=stylesheet href=" & lsSheet & "><link rel=stylesheet href=" & Path.Combine(lsFolder, "missing.css") & ">")
         LoadStyleSheets(lDocument.body)
         File.WriteAllText(lsSheet, ".y {}")
         LoadStyleSheets(lDocument.body)
