@@ -8,7 +8,7 @@ Partial Public Class WADImgSelectBox
         InitializeComponent()
         Mode = BExFileSelectMode.ANYFILE
         Foldername = WADMimeServer.GetDefaultDir(WADMimeServer.EnumMimeType.IMG)
-        DirectCast(Me, UserControl).Text = WADMimeServer.GetDefaultDir(WADMimeServer.EnumMimeType.IMG)
+        Text = WADMimeServer.GetDefaultDir(WADMimeServer.EnumMimeType.IMG)
     End Sub
     Public Property URL() As String
         Get

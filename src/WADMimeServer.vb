@@ -235,10 +235,8 @@ Public Class WADMimeServer
        ''' change.
        ''' </summary>
        Private Shared Sub RectifyMimeDirectoryEntry(ByVal ilr As DTSMimeDirectories.MIMEDIRECTORYRow)
-           Dim ls As String = ilr.MIMEDIR
            If ilr.MIMEDIR.StartsWith("/") Then
-               ls = ilr.MIMEDIR.Substring(1)
-               ilr.MIMEDIR = ls
+               ilr.MIMEDIR = ilr.MIMEDIR.Substring(1)
            End If
            ilr.TMSTMP = ""
            ilr.LANG = WADStatics.CurrentISOLang

@@ -28,13 +28,12 @@ Public Class WADStyleSheetServer
         ls = ExtractStyleSheets(iHTMLElement)
         If ls Is Nothing Then Exit Sub
         Dim lUrl As String, lFn As String
-        Dim lrrStyleSheet As DTSStyleSheets.STYLESHEETRow, ls0 As String
+        Dim lrrStyleSheet As DTSStyleSheets.STYLESHEETRow
         For Each lUrl In ls
             lFn = WADMimeServer.ResolveURLToFN(lUrl)
             lrrStyleSheet = BExCommonData.SelectSingleRow(msDTSStyles.STYLESHEET, "STYLESHEET='" & lUrl.Replace("'", "''") & "'")
             If lrrStyleSheet Is Nothing AndAlso System.IO.File.Exists(lFn) Then
-                ls0 = BExFileServices.FileToStringFN(lFn)
-                LoadStyleSheet(lUrl, ls0)
+                LoadStyleSheet(lUrl, BExFileServices.FileToStringFN(lFn))
             End If
 
         Next
@@ -139,7 +138,7 @@ Public Class WADStyleSheetServer
                     End If
                     If lTagName = String.Empty Then lTagName = "NULL"
                     If lClassName <> String.Empty Then
-                        Dim qrCSSClassNameRow As DTSStyleSheets.CSSCLASSNAMERow = msDTSStyles.CSSCLASSNAME.AddCSSCLASSNAMERow(iStyleSheetRelativeURL, lTagName, lClassName)
+                        msDTSStyles.CSSCLASSNAME.AddCSSCLASSNAMERow(iStyleSheetRelativeURL, lTagName, lClassName)
                     End If
                 End If
                 ' Resuming after the match keeps the scan moving forward.
