@@ -296,7 +296,7 @@ Public Class WADMimeServer
        ''' <summary>
        ''' Mount point from the settings, with %SYSTEM% replaced by the current system id.
        ''' </summary>
-       Friend Shared ReadOnly Property CurrentSystemMimeRootDirXX() As String
+       Friend Shared ReadOnly Property CurrentSystemMimeRootDir() As String
            Get
                Return PubSettings.AppSettings.MimeSyncSettings.MimeMountPoint.Replace("%SYSTEM%", WADStatics.BWSystem)
            End Get
